@@ -394,7 +394,7 @@ Class Script2exe
             p.StandardInput.WriteLine(vbTab + vbTab + vbTab + "outbuf[x]=FugoTango[1]" +
                                       " hyphen FugoTango[2];")
             ' Two different names share one sign here. Unrelated names get ●. When the shorter
-            ' name ends the longer one, a prifixok match on substr(pL,1,RLENGTH-1) marks x or x-1,
+            ' name ends the longer one, a prifixok match on the part of pL before it marks x or x-1,
             ' whichever holds pL, and otherwise the current entry gets a leading ▼.
             p.StandardInput.WriteLine(vbTab + vbTab + vbTab + "if(FugoTango[1]==oldfugo && FugoTango[2] != oldword){")
             p.StandardInput.WriteLine(vbTab + vbTab + vbTab + vbTab + "if(length(FugoTango[2]) > " +
@@ -405,7 +405,7 @@ Class Script2exe
             p.StandardInput.WriteLine(vbTab + vbTab + vbTab + vbTab + "}")
             p.StandardInput.WriteLine("")
             p.StandardInput.WriteLine(vbTab + vbTab + vbTab + vbTab + "if(match(pL ,pS ""$"")){")
-            p.StandardInput.WriteLine(vbTab + vbTab + vbTab + vbTab + vbTab + "if(match(substr(pL,1,RLENGTH-1)," +
+            p.StandardInput.WriteLine(vbTab + vbTab + vbTab + vbTab + vbTab + "if(match(substr(pL,1,RSTART-1)," +
                                       "prifixok)){")
             ' outbuf[x,1] is a separate SUBSEP key, so the entry text stays unchanged. Style 1
             ' moves such entries to prifixdb and style 2 leaves them out.
@@ -451,7 +451,7 @@ Class Script2exe
                                       "print ""。"";")
             p.StandardInput.WriteLine(vbTab + vbTab + vbTab + "")
             p.StandardInput.WriteLine("###")
-            p.StandardInput.WriteLine(vbTab + "if(ppp>1){")
+            p.StandardInput.WriteLine(vbTab + "if(ppp>0){")
             p.StandardInput.WriteLine(vbTab + vbTab + "print ""\n##########　許容接頭辞除外リスト　##############""")
             p.StandardInput.WriteLine(vbTab + vbTab + "print ""許容接頭辞: "" prifixok ""\n"";")
             p.StandardInput.WriteLine(vbTab + vbTab + "for(x=1;x<=ppp;x++)")
@@ -483,8 +483,8 @@ Class Script2exe
                 "                match(buf1[j],/図[０-９]+[Ａ-Ｚａ-ｚ０-９－]*/);")
             p.StandardInput.WriteLine("                ppp = ""　　【"" substr(buf1[j],RSTART,RLENGTH) ""】"" ;")
             p.StandardInput.WriteLine("                pos = index(buf1[j],""。"")       ")
-            ' tmpbuf starts right after the figure id and runs to one character past the first 。.
-            p.StandardInput.WriteLine("                tmpbuf=substr(buf1[j],RSTART+RLENGTH,pos-RSTART-RLENGTH+2);")
+            ' tmpbuf starts right after the figure id and runs to the first 。.
+            p.StandardInput.WriteLine("                tmpbuf=substr(buf1[j],RSTART+RLENGTH,pos-RSTART-RLENGTH+1);")
             p.StandardInput.WriteLine("                gsub(/本実施例(の|に係る)/,""本発明の一実施例に係る""," +
                                       "tmpbuf); ")
             p.StandardInput.WriteLine("                gsub(/本実施の形態(の|に係る)/,""本発明の一実施の形態に係る""," +
