@@ -59,7 +59,7 @@ Class Script2exe
             ' 閉じる 
             sw.Close()
             ' awkの引数として一時ファイルのパスも指定する 
-            startinfo.Arguments = para + " " + path
+            startinfo.Arguments = para + " """ + path + """"
         End If
 
         Dim filename = System.IO.Path.GetFileName(Assembly.GetExecutingAssembly().Location)

@@ -50,6 +50,8 @@ Public Class YaFooGOTests
         Assert.Contains("【符号の説明】" + vbLf + "２…ギア" + vbLf + "１０…軸" + vbLf + "２０…ローラ" + vbLf +
                         "Ｓ２…ステップ" + vbLf + "Ｓ１０…ステップ" + vbLf, out)
         Assert.Contains(vbLf + "　２…ギア、１０…軸、２０…ローラ、Ｓ２…ステップ、Ｓ１０…ステップ。" + vbLf, out)
+        Dim spaced = Directory.CreateDirectory(Path.Combine(NewDir(), "temp folder")).FullName
+        Assert.Contains(vbLf + "　２…ギア。" + vbLf, Run("【発明の詳細な説明】" + vbLf + "ギア２。" + vbLf, tmpdir:=spaced)(0))
     End Sub
 
     <Fact>
