@@ -32,7 +32,6 @@ Class Script2exe
         ' 標準入力をリダイレクトしてStandardInputで制御出来るようにする 
         startinfo.RedirectStandardInput = True
 
-        Dim txt0 As String = Nothing
         ' 対象となるテキストファイルのパス 
         Dim path As String = Nothing
         Dim p As Process = Nothing
@@ -52,10 +51,9 @@ Class Script2exe
             Dim sw As New StreamWriter(path, False, sjis)
 
             ' 標準入力から一時ファイルに書き込む 
-            txt0 = Console.In.ReadToEnd()
             ' The whole input is held in memory. Empty input yields an empty data file and empty
             ' report sections.
-            sw.Write(txt0)
+            sw.Write(Console.In.ReadToEnd())
             ' 閉じる 
             sw.Close()
             ' awkの引数として一時ファイルのパスも指定する 
