@@ -15,8 +15,7 @@ Class Script2exe
         Dim mawkver = " {1.3.3 Adaptation for MBCS (P. yedoensis R28) by SAMPLE Taro} "
 
         ' コマンドライン引数にオプションを行う 
-        If args.Length = 0 Then
-        Else
+        If args.Length <> 0 Then
             ' Each argument is joined with one space and no quoting. The arguments go after the
             ' program option and before the data file path, so awk treats them as its own options
             ' or extra input files.
