@@ -45,7 +45,7 @@ Public Class YaFooGOTests
     End Function
 
     <Fact>
-    Sub Job1_SignTableSortedBySignNumber()
+    Sub SignTableSortedBySignNumber()
         Dim out = Report("ローラ２０は軸１０に付く。ステップＳ１０の前にステップＳ２を行う。ギア２とローラ２０。")
         Assert.Contains("【符号の説明】" + vbLf + "２…ギア" + vbLf + "１０…軸" + vbLf + "２０…ローラ" + vbLf +
                         "Ｓ２…ステップ" + vbLf + "Ｓ１０…ステップ" + vbLf, out)
@@ -55,7 +55,7 @@ Public Class YaFooGOTests
     End Sub
 
     <Fact>
-    Sub Job2_SignCheckMarksConflictsAndListsAllowedPrefix()
+    Sub SignCheckMarksConflictsAndListsAllowedPrefix()
         Dim out = Report("ローラ２０は、アーム２０に付く。ローラ２１は、駆動ローラ２１とも呼ぶ。ギア２は、直接ギア２とも呼ぶ。")
         Assert.Contains(vbLf + "２…ギア" + vbLf + "２０…アーム" + vbLf + "●２０…ローラ" + vbLf +
                         "２１…ローラ" + vbLf + "▼２１…駆動ローラ" + vbLf, out)
@@ -65,14 +65,14 @@ Public Class YaFooGOTests
     End Sub
 
     <Fact>
-    Sub Job3_NoiseAndOmissionsAreNotTaken()
+    Sub NoiseAndOmissionsAreNotTaken()
         Dim out = Report("特開２０１０－１２３４５６号公報の装置１。実施例１０では２０２０年１月に膜厚１５μｍとした。" +
                          "数式５、各部材６、濃度７ｐｐｍ、ローラ，と上記ローラ８。")
         Assert.Contains(vbLf + "　１…装置、８…ローラ。" + vbLf, out)
     End Sub
 
     <Fact>
-    Sub Job4_FigureDescriptionsSortedByNumber()
+    Sub FigureDescriptionsSortedByNumber()
         Dim out = Report("図１０は、本実施形態の制御を示すフローチャートである。" + vbLf +
                          "図２は、本実施形態のローラの側面図である。" + vbLf +
                          "図１は、本実施形態の装置の斜視図である。図１に示すように、装置１はギア２を備える。")
@@ -83,7 +83,7 @@ Public Class YaFooGOTests
     End Sub
 
     <Fact>
-    Sub Job5_OptionsFileInWorkingDirectory()
+    Sub OptionsFileInWorkingDirectory()
         Dim dir = NewDir()
         File.WriteAllText(Path.Combine(dir, "YAFooGo_Options.txt"),
                           "＃ 保護する用語" + vbLf + "かしめ部材" + vbLf + "【ハイフン】" + vbTab + "：" + vbLf, sjis)
@@ -92,7 +92,7 @@ Public Class YaFooGOTests
     End Sub
 
     <Fact>
-    Sub Job6_ArgumentsAreReadBeforeTheData()
+    Sub ArgumentsAreReadBeforeTheData()
         Dim extra = Path.Combine(NewDir(), "extra.txt")
         File.WriteAllText(extra, "【発明の詳細な説明】" + vbLf + "ギア７。" + vbLf, sjis)
         Dim out = Run("アーム８。" + vbLf, args:=extra)(0)
@@ -100,7 +100,7 @@ Public Class YaFooGOTests
     End Sub
 
     <Fact>
-    Sub Job7_MissingAwkIsReportedAndTheTemporaryFileDeleted()
+    Sub MissingAwkIsReportedAndTheTemporaryFileDeleted()
         Dim tmp = NewDir()
         Dim result = Run("ギア２。" + vbLf, withAwk:=False, tmpdir:=tmp)
         Assert.Contains("YaFooGO.exeの実行には　mawk.exe　が必要です。", result(1))
@@ -109,7 +109,7 @@ Public Class YaFooGOTests
     End Sub
 
     <Fact>
-    Sub Job8_EmptyInputPrintsHeadings()
+    Sub EmptyInputPrintsHeadings()
         Dim out = Run("")(0)
         Assert.Contains("【符号の説明】" + vbLf + vbLf + vbLf + "======== style 2 ==========", out)
         Assert.Contains("【符号の説明】" + vbLf + "。" + vbLf, out)
